@@ -12,11 +12,31 @@ Friend Module ActiveXControlHelpers
         GetType(ContainerControl).GetField("activeControl", BindingFlags.Instance Or BindingFlags.NonPublic), _
         GetType(ContainerControl).GetField("active_control", BindingFlags.Instance Or BindingFlags.NonPublic))
 
+    ' The system colours by their Win32 index: an OLE colour with the high bit set names one by
+    ' that index. Mono's ColorTranslator converts these as plain colours, so they are mapped here.
+    Private ReadOnly SystemColorIndexes() As KnownColor = { _
+        KnownColor.ScrollBar, KnownColor.Desktop, KnownColor.ActiveCaption, KnownColor.InactiveCaption, _
+        KnownColor.Menu, KnownColor.Window, KnownColor.WindowFrame, KnownColor.MenuText, _
+        KnownColor.WindowText, KnownColor.ActiveCaptionText, KnownColor.ActiveBorder, _
+        KnownColor.InactiveBorder, KnownColor.AppWorkspace, KnownColor.Highlight, _
+        KnownColor.HighlightText, KnownColor.Control, KnownColor.ControlDark, KnownColor.GrayText, _
+        KnownColor.ControlText, KnownColor.InactiveCaptionText, KnownColor.ControlLightLight, _
+        KnownColor.ControlDarkDark, KnownColor.ControlLight, KnownColor.InfoText, KnownColor.Info, _
+        CType(0, KnownColor), KnownColor.HotTrack, KnownColor.GradientActiveCaption, _
+        KnownColor.GradientInactiveCaption, KnownColor.MenuHighlight, KnownColor.MenuBar}
+
     Friend Function GetOleColorFromColor(ByVal inColor As Color) As Integer
+        Dim index As Integer = Array.IndexOf(SystemColorIndexes, inColor.ToKnownColor())
+        If inColor.IsSystemColor AndAlso index >= 0 Then
+            Return &H80000000 Or index
+        End If
         Return ColorTranslator.ToOle(inColor)
     End Function
 
     Friend Function GetColorFromOleColor(ByVal oleColor As Integer) As Color
+        If oleColor < 0 Then
+            Return Color.FromKnownColor(SystemColorIndexes(oleColor And &HFF))
+        End If
         Return ColorTranslator.FromOle(oleColor)
     End Function
 
