@@ -41,10 +41,10 @@ Module DailyDilbertService
     Private Sub Answer(ByVal context As HttpListenerContext, ByVal folder As String)
         Dim body As String
         Dim cartoon As String = LatestCartoon(folder)
-        If context.Request.Headers("SOAPAction") <> """http://tempuri.org/DailyDilbertImage""" Then
-            body = Fault(context.Response, "Unknown operation " & context.Request.Headers("SOAPAction"))
-        ElseIf cartoon Is Nothing Then
-            body = Fault(context.Response, "No cartoon in " & folder)
+        If cartoon Is Nothing Then
+            context.Response.StatusCode = 500
+            body = "<soap:Fault><faultcode>soap:Server</faultcode><faultstring>" & SecurityElement.Escape("No cartoon in " & folder) & _
+                "</faultstring></soap:Fault>"
         Else
             body = "<DailyDilbertImageResponse xmlns=""http://tempuri.org/""><DailyDilbertImageResult>" & _
                 Convert.ToBase64String(File.ReadAllBytes(cartoon)) & "</DailyDilbertImageResult></DailyDilbertImageResponse>"
@@ -56,11 +56,5 @@ Module DailyDilbertService
         context.Response.OutputStream.Write(bytes, 0, bytes.Length)
         context.Response.Close()
     End Sub
-
-    Private Function Fault(ByVal response As HttpListenerResponse, ByVal message As String) As String
-        response.StatusCode = 500
-        Return "<soap:Fault><faultcode>soap:Server</faultcode><faultstring>" & SecurityElement.Escape(message) & _
-            "</faultstring></soap:Fault>"
-    End Function
 
 End Module
