@@ -214,7 +214,12 @@ Imports System.Windows.Forms.Design
         ' constructor throw.
         Dim dilbertstream As New IO.MemoryStream(DayCartoon.DailyDilbertImage)
         With DilbertPictureBox
+            ' The replaced image is disposed, which also lets go of the stream it was read from.
+            Dim previousImage As System.Drawing.Image = .Image
             .Image = System.Drawing.Image.FromStream(dilbertstream)
+            If Not previousImage Is Nothing Then
+                previousImage.Dispose()
+            End If
             ' The 3D border is set only here, so the picture box keeps its designer border until
             ' the first image arrives.
             .BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
