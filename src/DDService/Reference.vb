@@ -4,7 +4,8 @@ Imports System.Web.Services.Protocols
 Namespace DDService
 
     ''' <summary>
-    ''' Client proxy of the DailyDilbert SOAP web service, at the URL of the WebServiceUrl setting.
+    ''' Client proxy of the DailyDilbert SOAP web service, at the URL of the setting
+    ''' DailyDilbertControl_DDService_DailyDilbert.
     ''' </summary>
     <WebServiceBinding(Name:="DailyDilbertSoap", [Namespace]:="http://tempuri.org/")> _
     Partial Public Class DailyDilbert
