@@ -6,7 +6,7 @@ Imports DailyDilbertExample
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Jobs 1 and 2: both controls hosted by the example, and the cartoon retrieved from the
+''' Both controls hosted by the example, and the cartoon retrieved from the
 ''' DailyDilbert stand-in on loopback.
 ''' </summary>
 Public Class ExampleHostTests

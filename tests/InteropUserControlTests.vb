@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 
 ''' <summary>
-''' Jobs 3 to 8: the interop plumbing of both controls, used the way a container uses them.
+''' The interop plumbing of both controls, used the way a container uses them.
 ''' </summary>
 Public Class InteropUserControlTests
 
